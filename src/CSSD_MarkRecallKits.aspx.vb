@@ -333,6 +333,7 @@ Partial Class CSSD_MarkRecallKits
                             objblItemDet.ActUSCode = CType(Session("UserCode"),String)
                             objblItemDet.Itemcode = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnitcode"),HtmlInputHidden).Value)
                             objblItemDet.Batchno = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnbatchno"),HtmlInputHidden).Value)
+                            objblItemDet.Stnslno = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnstnslno"),HtmlInputHidden).Value)
                             objblItemDet.editmode = CType(rptItemcallEdit.Items(X).FindControl("hidEdit"),HtmlInputHidden).Value
                             objblItemDet.deletemode = CType(rptItemcallEdit.Items(X).FindControl("hidRemove"),HtmlInputHidden).Value
                             recallItemList.Add(objblItemDet)
@@ -553,6 +554,7 @@ Partial Class CSSD_MarkRecallKits
                         dT.Clear()
                         For i As Integer = 0 To rptItemcallEdit.Items.Count - 1
                             dr = dT.NewRow()
+                            Slno = Slno + 1
                             dr("SLno") = Slno
                             dr("IT_CODE") = CType(.Items(i).FindControl("hdnitcode"),HtmlInputHidden).Value
                             dr("ITC_DESC") = CType(.Items(i).FindControl("hdnitname"),HtmlInputHidden).Value
