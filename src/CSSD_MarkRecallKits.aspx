@@ -19,7 +19,11 @@
             $('#txtFrom, #txtTo').datepicker({ dateFormat: 'dd/mm/yy' });
         }
         function ShowError(title, message) {
-            $('<div></div>').text(message).dialog({ title: title, modal: true, buttons: { OK: function () { $(this).dialog('close'); } } });
+            $('<div></div>').text(message).dialog({
+                title: title, modal: true,
+                buttons: { OK: function () { $(this).dialog('close'); } },
+                close: function () { $(this).dialog('destroy').remove(); }
+            });
         }
         function SetDataTable() {
             if (!$.fn.dataTable.isDataTable('#tblItemcall')) {
