@@ -3,7 +3,7 @@ Imports Npgsql
 
 ''' <summary>
 ''' One test for each job of CSSD_MarkRecallKits.aspx, against the site that run.sh starts.
-''' Each test adds its own recall rows, under an item code of its own, at two test outlets.
+''' Each test adds its own recall rows, under an item code of its own, at test outlets.
 ''' </summary>
 Public Class MarkRecallKitsTests
     Private Const Connection As String = "Host=localhost;Database=cas;Username=cas;Password=cas"
@@ -11,7 +11,7 @@ Public Class MarkRecallKitsTests
     Private ReadOnly item As String = "T" & Guid.NewGuid().ToString("N").Substring(0,10)
 
     Public Sub New()
-        Exec("INSERT INTO station_master VALUES (901,'Test Ward 1'),(902,'Test Ward 2') ON CONFLICT DO NOTHING")
+        Exec("INSERT INTO station_master VALUES (901,'Test Ward 1'),(902,'Test Ward 2'),(903,'Test Ward 3') ON CONFLICT DO NOTHING")
         Exec("INSERT INTO item_master VALUES (@p0,'Test Kit') ON CONFLICT DO NOTHING",item)
     End Sub
 
@@ -118,6 +118,19 @@ Public Class MarkRecallKitsTests
     End Sub
 
     <Fact>
+    Public Sub MarkKits_StoresNoRowWhenOneOfTheSaveFails()
+        AddRecall(1,901,0)
+        AddRecall(2,901,0)
+        page.SignIn("U2")
+        Dim row1 As String = page.Row("hdnbatchno",Batch(1))
+        Dim row2 As String = page.Row("hdnbatchno",Batch(2))
+
+        page.Click("btSave",Fields(row1 & "chkSelect","on",row1 & "txtActTaken","Re-sterilised",row2 & "chkSelect","on",row2 & "txtActTaken","Discarded",row2 & "hdnslno","no outlet"))
+        Assert.Contains(Warning("Sorry, Unable to save...Something went wrong "),page.Html)
+        Assert.Equal("NULL|NULL",Marking(1,901))
+    End Sub
+
+    <Fact>
     Public Sub SearchView_ListsTheKitsMarkedInTheRange_WarnsWhenFromIsAfterTo()
         AddRecall(1,901,0,"Marked then",20)
         AddRecall(2,901,0,"Marked lately",2)
@@ -168,6 +181,7 @@ Public Class MarkRecallKitsTests
     Public Sub SaveEditList_UpdatesTheEditedOutletAndUnmarksTheDeletedOne()
         AddRecall(1,901,0,"Old A",1)
         AddRecall(1,902,0,"Old B",1)
+        AddRecall(1,903,0,"Old C",1)
         OpenEdit()
 
         page.Click(page.Row("hdnstnslno","902") & "lnkDelete")
@@ -181,6 +195,7 @@ Public Class MarkRecallKitsTests
         Assert.Contains("ShowError('Info','Data saved successfully');",page.Html)
         Assert.Equal("New A|U7",Marking(1,901))
         Assert.Equal("NULL|NULL",Marking(1,902))
+        Assert.Equal("Old C|U0",Marking(1,903))
     End Sub
 
     <Fact>
