@@ -7,7 +7,7 @@ mode=${1:-start}
 root=$(cd "$(dirname "$0")" && pwd)
 run=/tmp/cssd-run
 mkdir -p "$run"
-export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
+export DEBIAN_FRONTEND=noninteractive
 
 # Debian packages: Mono (with fastcgi host), nginx and PostgreSQL 15.
 if ! command -v mono >/dev/null || ! command -v fastcgi-mono-server4 >/dev/null ||
