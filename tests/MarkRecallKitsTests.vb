@@ -110,24 +110,16 @@ Public Class MarkRecallKitsTests
         Assert.Contains(Warning("Please enter action taken..."),page.Html)
         Assert.Equal("NULL|NULL",Marking(1,901))
 
+        ' One row that can't be stored (no such outlet) leaves the other unstored too.
+        page.Click("btSave",Fields(row1 & "chkSelect","on",row1 & "txtActTaken","Re-sterilised",row2 & "chkSelect","on",row2 & "txtActTaken","Discarded",row2 & "hdnslno","no outlet"))
+        Assert.Contains(Warning("Sorry, Unable to save...Something went wrong "),page.Html)
+        Assert.Equal("NULL|NULL",Marking(1,901))
+
         page.Click("btSave",Fields(row1 & "chkSelect","on",row1 & "txtActTaken","Re-sterilised, don't reuse",row2 & "chkSelect",Nothing))
         Assert.Contains("ShowError('Info','Data saved successfully');",page.Html)
         Assert.Equal("Re-sterilised, don't reuse|U2",Marking(1,901))
         Assert.Equal("NULL|NULL",Marking(2,901))
         Assert.DoesNotContain(Batch(1),Panel("divItemCall","divItemCallView"))
-    End Sub
-
-    <Fact>
-    Public Sub MarkKits_StoresNoRowWhenOneOfTheSaveFails()
-        AddRecall(1,901,0)
-        AddRecall(2,901,0)
-        page.SignIn("U2")
-        Dim row1 As String = page.Row("hdnbatchno",Batch(1))
-        Dim row2 As String = page.Row("hdnbatchno",Batch(2))
-
-        page.Click("btSave",Fields(row1 & "chkSelect","on",row1 & "txtActTaken","Re-sterilised",row2 & "chkSelect","on",row2 & "txtActTaken","Discarded",row2 & "hdnslno","no outlet"))
-        Assert.Contains(Warning("Sorry, Unable to save...Something went wrong "),page.Html)
-        Assert.Equal("NULL|NULL",Marking(1,901))
     End Sub
 
     <Fact>
