@@ -46,7 +46,7 @@ Partial Class CSSD_MarkRecallKits
         Dim dt As New DataTable
         Dim objBLL As New CssdBLL
         Dim msg As String = ""
-        If (IsDBNull(Me.txtFrom.Value) And IsDBNull(Me.txtTo.Value)) Then
+        If (String.IsNullOrEmpty(Me.txtFrom.Value) And String.IsNullOrEmpty(Me.txtTo.Value)) Then
             _genFun.RunScript(Me,"ShowError('Warning','Please select a valid date range.');",True)
             Return False
         Else
