@@ -51,20 +51,20 @@ Partial Class CSSD_MarkRecallKits
             Return False
         Else
             Dim fdate As Date
-            Dim tudate As Date
+            Dim todate As Date
 
             ' The same "dd/MM/yyyy" pattern as Page_Load is used, so the default values parse back
             ' to the dates written.
             _genFun.ConvertToDate(Me.txtFrom.Value,fdate,"dd/MM/yyyy")
-            _genFun.ConvertToDate(Me.txtTo.Value,tudate,"dd/MM/yyyy")
+            _genFun.ConvertToDate(Me.txtTo.Value,todate,"dd/MM/yyyy")
 
             ' Equal From and To dates are accepted. Only a From date later than the To date is
             ' rejected.
-            If fdate > tudate Then
+            If fdate > todate Then
                 _genFun.RunScript(Me,"ShowError('Warning','To date must be greater than From date.');",True)
                 Return False
             Else
-                dt = objBLL.GetRecallItemMarkingView(fdate,tudate)
+                dt = objBLL.GetRecallItemMarkingView(fdate,todate)
             End If
 
             If dt.Rows.Count > 0 Then
@@ -224,7 +224,7 @@ Partial Class CSSD_MarkRecallKits
 
         Dim recallItemList As New List(Of Cylaza.Sysatro.CAS.Core.CSSDRecallItems)
         Dim objItemDet As Cylaza.Sysatro.CAS.Core.CSSDRecallItems
-        Dim objblItemDet As Cylaza.Sysatro.CAS.Core.CSSDRecallItems
+        Dim objEditItemDet As Cylaza.Sysatro.CAS.Core.CSSDRecallItems
         Dim objBLL As New CssdBLL
         Dim blRet As Boolean = False
         Try
@@ -327,16 +327,16 @@ Partial Class CSSD_MarkRecallKits
                             Exit Sub
                         Else
 
-                            objblItemDet = New Cylaza.Sysatro.CAS.Core.CSSDRecallItems
-                            objblItemDet.ActionTaken = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnActTaken"),HtmlInputHidden).Value.Replace("'","''"))
-                            objblItemDet.Remarks = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnRemarks"),HtmlInputHidden).Value.Replace("'","''"))
-                            objblItemDet.ActUSCode = CType(Session("UserCode"),String)
-                            objblItemDet.Itemcode = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnitcode"),HtmlInputHidden).Value)
-                            objblItemDet.Batchno = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnbatchno"),HtmlInputHidden).Value)
-                            objblItemDet.Stnslno = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnstnslno"),HtmlInputHidden).Value)
-                            objblItemDet.editmode = CType(rptItemcallEdit.Items(X).FindControl("hidEdit"),HtmlInputHidden).Value
-                            objblItemDet.deletemode = CType(rptItemcallEdit.Items(X).FindControl("hidRemove"),HtmlInputHidden).Value
-                            recallItemList.Add(objblItemDet)
+                            objEditItemDet = New Cylaza.Sysatro.CAS.Core.CSSDRecallItems
+                            objEditItemDet.ActionTaken = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnActTaken"),HtmlInputHidden).Value.Replace("'","''"))
+                            objEditItemDet.Remarks = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnRemarks"),HtmlInputHidden).Value.Replace("'","''"))
+                            objEditItemDet.ActUSCode = CType(Session("UserCode"),String)
+                            objEditItemDet.Itemcode = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnitcode"),HtmlInputHidden).Value)
+                            objEditItemDet.Batchno = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnbatchno"),HtmlInputHidden).Value)
+                            objEditItemDet.Stnslno = Trim(CType(rptItemcallEdit.Items(X).FindControl("hdnstnslno"),HtmlInputHidden).Value)
+                            objEditItemDet.editmode = CType(rptItemcallEdit.Items(X).FindControl("hidEdit"),HtmlInputHidden).Value
+                            objEditItemDet.deletemode = CType(rptItemcallEdit.Items(X).FindControl("hidRemove"),HtmlInputHidden).Value
+                            recallItemList.Add(objEditItemDet)
 
                         End If
 
@@ -395,7 +395,7 @@ Partial Class CSSD_MarkRecallKits
         Dim dt As New DataTable
         Dim objBLL As New CssdBLL
         Dim dr As DataRow
-        Dim tempSlnoADM As Integer = 0
+        Dim tempSlno As Integer = 0
 
         ' The item and batch codes come from hidden fields that are filled in the browser before
         ' this postback.
@@ -412,10 +412,10 @@ Partial Class CSSD_MarkRecallKits
             ' case-insensitive match.
             For i As Integer = 0 To dt.Rows.Count - 1
                 dr = dt.NewRow()
-                tempSlnoADM = tempSlnoADM + 1
-                dr("SlNo") = tempSlnoADM
+                tempSlno = tempSlno + 1
+                dr("SlNo") = tempSlno
 
-                dt.Rows(i)("slno") = tempSlnoADM
+                dt.Rows(i)("slno") = tempSlno
                 dt.Rows(i)("EditMode") = 0
                 dt.Rows(i)("RemoveMode") = 0
                 dt.Rows(i)("SaveMode") = 0
