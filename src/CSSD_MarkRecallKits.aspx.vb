@@ -309,7 +309,7 @@ Partial Class CSSD_MarkRecallKits
                     CheckCount()
                     Exit Sub
                 End If
-            ElseIf Trim(hdnStatus.Value = "E") Then
+            ElseIf Trim(hdnStatus.Value) = "E" Then
                 If rptItemcallEdit.Items.Count > 0 Then
 
                     For X As Int32 = 0 To rptItemcallEdit.Items.Count - 1
