@@ -216,7 +216,6 @@ Partial Class CSSD_MarkRecallKits
 
         Dim chksel As Boolean
 
-        Dim selectEditItem As New CheckBox
 
 
 
@@ -443,7 +442,6 @@ Partial Class CSSD_MarkRecallKits
             dT = New DataTable
             Slno = 0
             tempSlno = 0
-            Dim added As Boolean = False
             Dim _Gen As New GenFunction
             dT.Columns.Add("SLno")
             dT.Columns.Add("IT_CODE")
@@ -566,7 +564,6 @@ Partial Class CSSD_MarkRecallKits
                             dr("EditMode") = CType(.Items(i).FindControl("hidEdit"),HtmlInputHidden).Value
                             dr("RemoveMode") = CType(.Items(i).FindControl("hidRemove"),HtmlInputHidden).Value
                             dr("SaveMode") = CType(.Items(i).FindControl("hidSaved"),HtmlInputHidden).Value
-                            Dim _currSlNo As String = CType(.Items(i).FindControl("hidSLno"),HtmlInputHidden).Value
 
                             CType(.Items(i).FindControl("hidSaved"),HtmlInputHidden).Value = 0
                             ' The row whose hidSLno equals the command argument is flagged rather
